@@ -3,7 +3,7 @@ Imports System.Windows.Forms
 
 Public Class Helper
 
-    Protected Function GetConnectionString() As String
+    Protected Friend Function GetConnectionString() As String
         Dim sConn As String
         Dim sFileName As String
         Dim oReader As StreamReader
