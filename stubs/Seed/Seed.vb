@@ -20,7 +20,7 @@ Public Module Seed
 
     Private Sub Placeholder(ByVal sFile As String)
         Directory.CreateDirectory(Path.GetDirectoryName(sFile))
-        File.WriteAllText(sFile, "placeholder for " & Path.GetFileName(sFile))
+        File.WriteAllText(sFile, "placeholder for " & sFile)
     End Sub
 
     ''' <summary>
@@ -42,9 +42,12 @@ Public Module Seed
         For Each sFile As String In {"SvrWorld.ico", "Web.config", "meltazo.udl", "images/custom/logo.gif", "bin/RpScheduler.exe", "msolap/msolap.asp"}
             Placeholder(Path.Combine(sPortal, sFile))
         Next
-        Dim sPump As String = Path.Combine(sRun, "pump")
-        Placeholder(Path.Combine(sPump, "msmdpump.dll"))
+        ' A pump folder that an earlier setup left in the web root, for the meltazo2014 connection.
+        Placeholder(Path.Combine(sRun, "wwwroot/meltazo2014/msmdpump.dll"))
+        File.WriteAllText(Path.Combine(sRun, "wwwroot/meltazo2014/msmdpump.ini"), "<ConfigurationSettings><ServerName>OLAP01</ServerName></ConfigurationSettings>")
         For Each sZip As String In {"isapi.dll", "isapi64.dll"}
+            Dim sPump As String = Path.Combine(sRun, "pump/" & sZip)
+            Placeholder(Path.Combine(sPump, "msmdpump.dll"))
             File.Delete(Path.Combine(sPortal, sZip))
             ZipFile.CreateFromDirectory(sPump, Path.Combine(sPortal, sZip))
         Next
@@ -73,11 +76,16 @@ Public Module Seed
         End Using
     End Sub
 
-    ''' <summary>The default web site on the web root, the portal's virtual directory and msolap.</summary>
+    ''' <summary>
+    ''' The default web site on the web root, the portal's virtual directory, msolap and a MELTAZO
+    ''' directory for Windows accounts.
+    ''' </summary>
     Public Sub SeedMetabase(ByVal sRun As String, ByVal sPortal As String)
         Dim oVDir = Function(sName As String, sPath As String) <Key Name=<%= sName %> Class="IIsWebVirtualDir"><Property Name="Path"><Value><%= sPath %></Value></Property></Key>
         Dim oRoot = oVDir("Root", Path.Combine(sRun, "wwwroot"))
-        oRoot.Add(oVDir("ReportPortal", sPortal), oVDir("msolap", Path.Combine(sPortal, "msolap")))
+        Dim oPump = oVDir("meltazo2014", Path.Combine(sRun, "wwwroot/meltazo2014"))
+        oPump.Add(<Property Name="AuthFlags"><Value>4</Value></Property>)
+        oRoot.Add(oVDir("ReportPortal", sPortal), oVDir("msolap", Path.Combine(sPortal, "msolap")), oPump)
         Dim oMetabase = <Metabase>
                             <Key Name="W3SVC" Class="IIsWebService">
                                 <Key Name="1" Class="IIsWebServer"><Property Name="ServerComment"><Value>Default Web Site</Value></Property><%= oRoot %></Key>

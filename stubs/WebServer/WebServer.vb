@@ -36,6 +36,7 @@ Module WebServer
             Using oClient
                 Dim oStream As NetworkStream = oClient.GetStream()
                 Dim aRequest As String() = ReadLine(oStream).Split(" "c)
+                If aRequest.Length < 3 Then Return
                 Dim oHeaders As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
                 Dim sLine As String = ReadLine(oStream)
                 Do While sLine <> ""
