@@ -62,7 +62,7 @@ Public Class Zip
         ' GetFullPath resolves ".." parts, and the trailing backslash stops "C:\App2" from
         ' matching a base of "C:\App".
         Dim sBase As String = Path.GetFullPath(sFolderPath & "\")
-        If Not sBase.EndsWith("\") Then sBase &= "\"
+        If Not sBase.EndsWith(Path.DirectorySeparatorChar) Then sBase &= Path.DirectorySeparatorChar
         Return Path.GetFullPath(sPath).StartsWith(sBase, StringComparison.OrdinalIgnoreCase)
     End Function
 

@@ -491,7 +491,7 @@ Public Class frmLiveUpdate
 
     Private Function IsInFolder(ByVal sPath As String, ByVal sFolder As String) As Boolean
         Try
-            Dim sBase As String = Path.GetFullPath(sFolder).TrimEnd("\"c) & "\"
+            Dim sBase As String = Path.GetFullPath(sFolder).TrimEnd(Path.DirectorySeparatorChar) & Path.DirectorySeparatorChar
             Return Path.GetFullPath(sPath).StartsWith(sBase, StringComparison.OrdinalIgnoreCase)
         Catch ex As Exception
             Return False
