@@ -62,6 +62,11 @@ Public Module Seed
             oKey.SetValue("VersionNumber", "1.0")
             oKey.SetValue("OrderNumber", New GalriTra.Encoder().Encrypt("RP-1001"))
         End Using
+        ' The portal's scheduling service, installed from the portal folder.
+        Using oKey As RegistryKey = Registry.LocalMachine.CreateSubKey("SYSTEM\CurrentControlSet\Services\RpScheduler")
+            oKey.SetValue("ImagePath", Path.Combine(sPortal, "bin/RpScheduler.exe"))
+            oKey.SetValue("Status", "Running")
+        End Using
         Using oKey As RegistryKey = Registry.ClassesRoot.CreateSubKey(MeltazoClsid)
             oKey.SetValue("", Path.Combine(sRun, "meltazo/msxaserv.dll"))
         End Using
