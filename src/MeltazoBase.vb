@@ -15,16 +15,19 @@ Public Class MeltazoBase
     Private sMeltazoMsg As String = ""
 
     ''' <summary>
-    ''' A "DOMAIN\user" name is split into its domain and user; a plain name is a local account.
+    ''' A plain user name is a local account.
     ''' </summary>
     Protected Function ValidateLogin(ByVal sUserName As String, ByVal sPassword As String) As Boolean
-        Dim sDomain As String = "."
+        Dim aAccount As String() = SplitAccount(sUserName)
+        Return New UserHelper().ValidateLogin(aAccount(1), sPassword, If(aAccount(0) = "", ".", aAccount(0)))
+    End Function
+
+    ''' <summary>
+    ''' The domain ("" for none) and the user of a "DOMAIN\user" name.
+    ''' </summary>
+    Private Function SplitAccount(ByVal sUserName As String) As String()
         Dim i As Integer = sUserName.IndexOf("\")
-        If i <> -1 Then
-            sDomain = sUserName.Substring(0, i)
-            sUserName = sUserName.Substring(i + 1)
-        End If
-        Return New UserHelper().ValidateLogin(sUserName, sPassword, sDomain)
+        Return {If(i = -1, "", sUserName.Substring(0, i)), sUserName.Substring(i + 1)}
     End Function
 
     ''' <summary>
@@ -167,8 +170,8 @@ Public Class MeltazoBase
         Try
             Dim oClient As New WebClient
             If sUserName <> "" Then
-                Dim i As Integer = sUserName.IndexOf("\")
-                oClient.Credentials = New NetworkCredential(sUserName.Substring(i + 1), sPassword, If(i = -1, "", sUserName.Substring(0, i)))
+                Dim aAccount As String() = SplitAccount(sUserName)
+                oClient.Credentials = New NetworkCredential(aAccount(1), sPassword, aAccount(0))
             End If
             oClient.Headers.Add("Content-Type", "text/xml")
             oClient.Headers.Add("SOAPAction", """urn:schemas-microsoft-com:xml-analysis:Discover""")

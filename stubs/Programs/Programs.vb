@@ -16,7 +16,7 @@ Module Programs
                 Process.Start("mono", String.Join(" ", aLines.Skip(1).Select(Function(s) """" & s & """")))
                 Console.WriteLine("Internet services successfully restarted")
             Case "notepad"
-                Dim sFile As String = args(1).Replace("\", "/")
+                Dim sFile As String = FindFile(Path.GetDirectoryName(args(1)), Path.GetFileName(args(1)))
                 Dim oForm As New Form With {.Text = Path.GetFileName(sFile) & " - Notepad", .Width = 640, .Height = 480}
                 Dim txtText As New TextBox With {.Multiline = True, .Dock = DockStyle.Fill, .ScrollBars = ScrollBars.Both, .Text = File.ReadAllText(sFile)}
                 oForm.Controls.Add(txtText)
@@ -26,4 +26,17 @@ Module Programs
                 Console.WriteLine(args(0) & " asked to open: " & String.Join(" ", args.Skip(1)))
         End Select
     End Sub
+
+    ''' <summary>
+    ''' Mono passes an unquoted argument through a shell's rules, which drop its backslashes: the
+    ''' file is found again by matching the rest of the name against the folders' entries.
+    ''' </summary>
+    Private Function FindFile(ByVal sFolder As String, ByVal sRest As String) As String
+        If File.Exists(Path.Combine(sFolder, sRest)) Then Return Path.Combine(sFolder, sRest)
+        For Each sEntry As String In Directory.GetDirectories(sFolder).Where(Function(d) sRest.StartsWith(Path.GetFileName(d)))
+            Dim sFile As String = FindFile(sEntry, sRest.Substring(Path.GetFileName(sEntry).Length))
+            If sFile IsNot Nothing Then Return sFile
+        Next
+        Return Nothing
+    End Function
 End Module

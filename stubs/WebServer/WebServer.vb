@@ -18,8 +18,8 @@ Module WebServer
     Sub Main(ByVal args As String())
         sMetabase = args(1)
         sLicenceHost = args(2).ToLower()
-        ' iisreset restarts this server from the pid file: its pid, then its arguments.
-        If args.Length > 3 Then File.WriteAllText(args(3), Process.GetCurrentProcess().Id & vbLf & String.Join(vbLf, args))
+        ' iisreset restarts this server from the pid file: its pid, then its program and arguments.
+        If args.Length > 3 Then File.WriteAllText(args(3), Process.GetCurrentProcess().Id & vbLf & GetType(WebServer).Assembly.Location & vbLf & String.Join(vbLf, args))
         Dim oListener As New TcpListener(IPAddress.Loopback, CInt(args(0)))
         oListener.Start()
         Console.WriteLine("Web stand-in on 127.0.0.1:" & args(0))
