@@ -3,7 +3,6 @@ Imports System.DirectoryServices
 Imports System.IO
 Imports System.Net
 Imports System.Text
-Imports System.Xml
 
 ''' <summary>
 ''' Base form of the two MELTAZO setup windows: the logon check, the IIS virtual directory and
