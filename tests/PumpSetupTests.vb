@@ -67,4 +67,22 @@ Public Class PumpSetupTests
             Assert.Equal(If(bDelete, "mssql/olap/bin/isapi", "wwwroot/meltazo2014"), PumpFile("meltazo2014", "msmdpump.dll").Replace("placeholder for " & Run.Folder & "/", "").Replace("/msmdpump.dll", ""))
         Next
     End Sub
+
+    Public Sub TestConnectsOnTheFirstClickAfterRestartIis()
+        Dim oForm As GalriTra.frmMeltazo2005 = OpenPumpSetup()
+        Dim sPidFile As String = Environment.GetEnvironmentVariable("WEB_PID_FILE")
+        Dim sListening As String = ":" & New Uri(Environment.GetEnvironmentVariable("http_proxy")).Port.ToString("X4") & " 00000000:0000 0A"
+        Click(oForm, "btnTest")
+        ' Only the first request to a restarted server is at risk, and not every time: three restarts.
+        For iRestart As Integer = 1 To 3
+            Dim sPid As String = File.ReadAllText(sPidFile).Split(CChar(vbLf))(0)
+            Click(oForm, "btnRestartIIS")
+            ' The new server listens (state 0A), seen without a request, which would warm it up; then a user's pause.
+            WaitFor(Function() File.ReadAllText(sPidFile).Split(CChar(vbLf))(0) <> sPid AndAlso File.ReadAllText("/proc/net/tcp").Contains(sListening))
+            Threading.Thread.Sleep(3000)
+            Messages.Clear()
+            Click(oForm, "btnTest")
+            Assert.Equal({"Successfully connected to MELTAZO service on: http://" & Run.Machine & "/meltazo2014/msmdpump.dll"}, Messages)
+        Next
+    End Sub
 End Class

@@ -53,8 +53,9 @@ Module WebServer
                 Dim iStatus As Integer = 200
                 Dim aReply As Byte() = Answer(aRequest(0), oUri, oHeaders, Encoding.UTF8.GetString(aBody), iStatus)
                 Console.WriteLine(aRequest(0) & " " & oUri.ToString() & " " & iStatus)
+                ' Reached as a proxy, Mono's client reads Proxy-Connection, not Connection, to know that the reply closes.
                 Dim sHeader As String = "HTTP/1.1 " & iStatus & " " & CType(iStatus, HttpStatusCode).ToString() & vbCrLf & _
-                    "Content-Length: " & aReply.Length & vbCrLf & "Connection: close" & vbCrLf
+                    "Content-Length: " & aReply.Length & vbCrLf & "Connection: close" & vbCrLf & "Proxy-Connection: close" & vbCrLf
                 If iStatus = 401 Then sHeader &= "WWW-Authenticate: Basic realm=""" & oUri.Host & """" & vbCrLf
                 Send(oStream, sHeader & vbCrLf)
                 If aRequest(0) <> "HEAD" Then oStream.Write(aReply, 0, aReply.Length)
