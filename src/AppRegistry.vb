@@ -17,6 +17,7 @@ Public Class AppRegistry
             End If
             If Not oKey Is Nothing Then
                 oKey.SetValue(sKey, sValue)
+                oKey.Close()
             End If
         Catch ex As Exception
             MsgBox("Update registry failed: " & ex.Message)

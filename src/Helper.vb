@@ -52,6 +52,7 @@ Public Class Helper
         Try
             Return oCmd.ExecuteReader(CommandBehavior.CloseConnection)
         Catch ex As Exception
+            oConn.Close()
             Throw New Exception(ex.Message + "; SQL: " + sSql)
         End Try
     End Function
@@ -83,8 +84,9 @@ Public Class Helper
         oCmd = New Data.SqlClient.SqlCommand(sSql, oConn)
         oConn.Open()
         Try
-            sResult = oCmd.ExecuteScalar
+            sResult = oCmd.ExecuteScalar & ""
         Catch ex As Exception
+            oConn.Close()
             Throw New Exception(ex.Message + "; SQL: " + sSql)
         End Try
         oConn.Close()

@@ -12,6 +12,8 @@ Public Class UserHelper
                  ByVal dwLogonType As Integer, ByVal dwLogonProvider As Integer, _
                  ByRef phToken As IntPtr) As Boolean
 
+    Private Declare Function CloseHandle Lib "kernel32.dll" (ByVal hObject As IntPtr) As Boolean
+
     ''' <summary>
     ''' Asks Windows to log the user on with the network logon type and the default provider. True
     ''' only when Windows accepts the name, password and domain together.
@@ -26,6 +28,7 @@ Public Class UserHelper
 
 
         If LogonUser(Username, Domain, Password, LOGON32_LOGON_NETWORK, LOGON32_PROVIDER_DEFAULT, pExistingTokenHandle) Then
+            CloseHandle(pExistingTokenHandle)
             Return True
         Else
             Return False

@@ -17,7 +17,7 @@ Public Class frmConfiguration
             ' A "/u=<arg>" argument hands only the text between the first and second "=" to
             ' msiexec and ends the process before InitializeComponent runs, so no form is ever
             ' shown in that mode.
-            If sConfig.Split("=")(0).ToLower = "/u" Then
+            If sConfig.ToLower.StartsWith("/u=") Then
 
                 Dim _sArgs As String = sConfig.Split("=")(1)
 

@@ -28,6 +28,7 @@ Public Class frmGalriTra
         If sMeltazoFolder = "" Then
             MsgBox("MELTAZO SDK 1.1 is not installed.")
             Me.Close()
+            Exit Sub
         End If
 
         Call SetURL()
@@ -285,10 +286,10 @@ Public Class frmGalriTra
         Dim sDSN As String
 
         sDSN = "<DataSource>" & vbCrLf & _
-               vbTab & "<DataSourceName>" & sDataSourceName & "</DataSourceName>" & vbCrLf & _
-               vbTab & "<DataSourceDescription>" & sDataSourceDescription & "</DataSourceDescription>" & vbCrLf & _
-               vbTab & "<URL>" & sDataSourceURL & "</URL>" & vbCrLf & _
-               vbTab & "<DataSourceInfo>" & sConnect & "</DataSourceInfo>" & vbCrLf & _
+               vbTab & "<DataSourceName>" & Security.SecurityElement.Escape(sDataSourceName) & "</DataSourceName>" & vbCrLf & _
+               vbTab & "<DataSourceDescription>" & Security.SecurityElement.Escape(sDataSourceDescription) & "</DataSourceDescription>" & vbCrLf & _
+               vbTab & "<URL>" & Security.SecurityElement.Escape(sDataSourceURL) & "</URL>" & vbCrLf & _
+               vbTab & "<DataSourceInfo>" & Security.SecurityElement.Escape(sConnect) & "</DataSourceInfo>" & vbCrLf & _
                vbTab & "<ProviderName>Microsoft XML for Analysis</ProviderName>" & vbCrLf & _
                vbTab & "<ProviderType>" & vbCrLf & _
                vbTab & vbTab & "<TDP/>" & vbCrLf & _
@@ -376,6 +377,7 @@ Public Class frmGalriTra
                 txtUsername.Text = conn.GetValue(conn.GetOrdinal("NtUserId")) & ""
                 txtPassword.Text = oPass.Decrypt(conn.GetValue(conn.GetOrdinal("NtPassword")) & "")
             End If
+            conn.Close()
         End If
 
         ' The confirmation box is filled so that values loaded here pass the match check in
@@ -464,11 +466,11 @@ Public Class frmGalriTra
         Dim node As XmlNode
         Dim sDataSource, sDescription, sUrl, sConnect, sServer As String
         For Each node In nodes
-            sDataSource = node.SelectSingleNode("DataSourceName").InnerText
-            sConnect = node.SelectSingleNode("DataSourceInfo").InnerText
+            sDataSource = node.SelectSingleNode("DataSourceName")?.InnerText
+            sConnect = node.SelectSingleNode("DataSourceInfo")?.InnerText & ""
             sServer = GetServerName(sConnect)
-            sDescription = node.SelectSingleNode("DataSourceDescription").InnerText
-            sUrl = node.SelectSingleNode("URL").InnerText
+            sDescription = node.SelectSingleNode("DataSourceDescription")?.InnerText
+            sUrl = node.SelectSingleNode("URL")?.InnerText
 
             Dim sCol(3) As String
             Dim lstItem As ListViewItem

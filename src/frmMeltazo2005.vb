@@ -72,6 +72,7 @@ Public Class frmMeltazo2005
                 Me.cboConnection.Items.Add(sConnString.ToLower.Replace("/msmdpump.dll", ""))
             End If
         Loop
+        oDr.Close()
 
         ' Any non-zero count is True. Selecting the first entry raises SelectedIndexChanged, which
         ' loads the folder, server name, security mode and user for it.
@@ -400,7 +401,7 @@ Public Class frmMeltazo2005
         ' ReadServerName reads this file back as XML at ConfigurationSettings/ServerName. The
         ' other values are fixed.
         sb.Append("<ConfigurationSettings>" & vbCrLf)
-        sb.Append("<ServerName>" & sServerName & "</ServerName>" & vbCrLf)
+        sb.Append("<ServerName>" & Security.SecurityElement.Escape(sServerName) & "</ServerName>" & vbCrLf)
         sb.Append("<SessionTimeout>3600</SessionTimeout>" & vbCrLf)
         sb.Append("<ConnectionPoolSize>100</ConnectionPoolSize>" & vbCrLf)
         sb.Append("<MinThreadPoolSize>250</MinThreadPoolSize>" & vbCrLf)
@@ -447,6 +448,7 @@ Public Class frmMeltazo2005
                 txtUsername.Text = oDr.GetValue(oDr.GetOrdinal("NtUserId")) & ""
                 txtPassword.Text = oEncoder.Decrypt(oDr.GetValue(oDr.GetOrdinal("NtPassword")) & "")
             End If
+            oDr.Close()
         End If
 
         ' Mirrors the loaded password so that the match check in SaveSettings passes.

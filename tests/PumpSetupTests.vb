@@ -68,6 +68,13 @@ Public Class PumpSetupTests
         Next
     End Sub
 
+    Public Sub SetupKeepsMarkupCharactersOfTheServerNameAsText()
+        Dim oForm As GalriTra.frmMeltazo2005 = OpenPumpSetup()
+        SetText(oForm, "txtServerName", "R&D<1>")
+        Setup(oForm, "meltazo2014", 0, False)
+        Assert.Equal("R&D<1>", Ctl(Of TextBox)(Open(New GalriTra.frmMeltazo2005), "txtServerName").Text)
+    End Sub
+
     Public Sub TestConnectsOnTheFirstClickAfterRestartIis()
         Dim oForm As GalriTra.frmMeltazo2005 = OpenPumpSetup()
         Dim sPidFile As String = Environment.GetEnvironmentVariable("WEB_PID_FILE")

@@ -58,6 +58,17 @@ Public Class SetupTests
         Assert.Equal({"Local", "Local", "Local", "Sales"}, oItems.Cast(Of ListViewItem).Select(Function(i) i.SubItems(1).Text).OrderBy(Function(s) s))
     End Sub
 
+    Public Sub SaveFileKeepsMarkupCharactersAsText()
+        Stubs.Seed.LayFolders(Run.Folder, Run.Portal)
+        Dim oForm As GalriTra.frmGalriTra = OpenSetup("Sales")
+        SetText(oForm, "txtDataSource", "R&D <Cubes>")
+        SetText(oForm, "txtServerName", "A&B")
+        CallPrivate(oForm, "txtServerName_KeyUp", Nothing, Nothing)
+        Click(oForm, "btnSaveFile")
+        Dim oItems As IEnumerable(Of ListViewItem) = Ctl(Of ListView)(Open(New GalriTra.frmGalriTra), "ListView1").Items.Cast(Of ListViewItem)
+        Assert.Equal({"A&B | R&D <Cubes>", "Local | Local"}, oItems.Select(Function(i) i.SubItems(1).Text & " | " & i.Text).OrderBy(Function(s) s))
+    End Sub
+
     Public Sub TestRejectsBadServerNamesAndReportsAMissingDirectory()
         Dim oForm As GalriTra.frmGalriTra = Open(New GalriTra.frmGalriTra)
         Click(oForm, "btnTest")

@@ -14,6 +14,16 @@ Public Class StartTests
         End Try
     End Sub
 
+    Public Sub BuildNumberFromTheDatabaseMayBeNull()
+        Dim oHelper As New GalriTra.Helper
+        oHelper.ExecuteSQL("UPDATE AppSettings SET ParamValue = NULL WHERE Param = 'BuildNumber'")
+        Try
+            Assert.Equal("", CallPrivate(New GalriTra.frmConfiguration, "GetBuildNumberFromDb"))
+        Finally
+            oHelper.ExecuteSQL("UPDATE AppSettings SET ParamValue = '100' WHERE Param = 'BuildNumber'")
+        End Try
+    End Sub
+
     Public Sub CheckForUpdateIsRefusedWithoutOrderNumberAndOnLicenceServersNo()
         Dim sOrder As String = oReg.GetRegistryValue("OrderNumber")
         Dim oForm As GalriTra.frmConfiguration = Open(New GalriTra.frmConfiguration)
