@@ -12,7 +12,7 @@ Public Class Helper
 
         sConn = ""
         sFileName = Application.StartupPath
-        sFileName = sFileName.Replace("\bin", "") & "\meltazo.udl"
+        sFileName = Regex.Replace(sFileName, "\\bin$", "") & "\meltazo.udl"
         If File.Exists(sFileName) Then
             Try
                 oReader = New StreamReader(sFileName)

@@ -65,7 +65,7 @@ Public Class SqlServer
 
     ''' <summary>
     ''' With no explicit path, the folder of the running assembly is used, lowercased and with
-    ''' "\bin" removed. For example, "C:\Portal\Bin" becomes "c:\portal".
+    ''' a last "\bin" removed. For example, "C:\Portal\Bin" becomes "c:\portal".
     ''' </summary>
     Private Function GetInstallPath() As String
         If sInstallPath <> "" Then
@@ -75,7 +75,7 @@ Public Class SqlServer
         Dim oAssembly As System.Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly
         Dim oInfo As New System.IO.FileInfo(oAssembly.Location)
         Dim sPath As String = oInfo.Directory.FullName
-        Return sPath.ToLower.Replace("\bin", "")
+        Return Regex.Replace(sPath.ToLower, "\\bin$", "")
     End Function
 
     ''' <summary>
@@ -167,6 +167,7 @@ Public Class SqlServer
                 sArr.Add(sContent)
             End If
         End While
+        sr.Close()
 
         SetProgressBarMax(sArr.Count + 2)
         For i As Long = 0 To sArr.Count - 1 Step 1

@@ -21,22 +21,26 @@ Public Class Zip
 
         objZipFile = New ZipFile(sFilePath)
 
-        'Read each file into a stream.
-        For Each objEntry In objZipFile
-            ' Folder entries are skipped; folders are made from file paths instead.
-            If objEntry.IsDirectory Then
-            Else
-                sTempFilePath = sInstallPath & "\" & objEntry.Name.ToString().Replace("/", "\")
-                ' Entries whose resolved path falls outside the install folder are skipped.
-                If IsInsideFolder(sTempFilePath, sInstallPath) Then
-                    FileStream = objZipFile.GetInputStream(objEntry)
-                    ' Parent folders must exist before File.Create opens the file.
-                    Call MakeFolders(objEntry.Name, sInstallPath)
-                    TotalBytes = MakeFile(FileStream, sTempFilePath)
+        Try
+            'Read each file into a stream.
+            For Each objEntry In objZipFile
+                ' Folder entries are skipped; folders are made from file paths instead.
+                If objEntry.IsDirectory Then
+                Else
+                    sTempFilePath = sInstallPath & "\" & objEntry.Name.ToString().Replace("/", "\")
+                    ' Entries whose resolved path falls outside the install folder are skipped.
+                    If IsInsideFolder(sTempFilePath, sInstallPath) Then
+                        FileStream = objZipFile.GetInputStream(objEntry)
+                        ' Parent folders must exist before File.Create opens the file.
+                        Call MakeFolders(objEntry.Name, sInstallPath)
+                        TotalBytes = MakeFile(FileStream, sTempFilePath)
+                        FileStream.Close()
+                    End If
                 End If
-            End If
-        Next
-        objZipFile.Close()
+            Next
+        Finally
+            objZipFile.Close()
+        End Try
 
     End Sub
 
@@ -77,17 +81,20 @@ Public Class Zip
         dwBufferSize = 2048
         Dim Buffer(dwBufferSize) As Byte
 
-        Do
-            dwBytesRead = oStream.Read(Buffer, 0, dwBufferSize)
-            ' Read returns 0 only at the end of the entry.
-            If (dwBytesRead > 0) Then
-                strmFile.Write(Buffer, 0, dwBytesRead)
-                TotalBytes += dwBytesRead
-            Else
-                Exit Do
-            End If
-        Loop
-        strmFile.Close()
+        Try
+            Do
+                dwBytesRead = oStream.Read(Buffer, 0, dwBufferSize)
+                ' Read returns 0 only at the end of the entry.
+                If (dwBytesRead > 0) Then
+                    strmFile.Write(Buffer, 0, dwBytesRead)
+                    TotalBytes += dwBytesRead
+                Else
+                    Exit Do
+                End If
+            Loop
+        Finally
+            strmFile.Close()
+        End Try
 
         Return TotalBytes
 

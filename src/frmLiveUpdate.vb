@@ -309,7 +309,10 @@ Public Class frmLiveUpdate
 
         SetControlPropertyValue(Me.Label1, "Text", "Decrypting...")
         RepaintForm()
-        Me.DecryptFile(Me.sPassword, Me._sEncryptedFile, sDecryptedFile)
+        If Not Me.DecryptFile(Me.sPassword, Me._sEncryptedFile, sDecryptedFile) Then
+            SetControlPropertyValue(Me.Label1, "Text", "")
+            Exit Sub
+        End If
 
         SetControlPropertyValue(Me.Label1, "Text", "Decompressing files...")
         Me.Unzip(sDecryptedFile, Me._sTargetFolder)
@@ -467,24 +470,27 @@ Public Class frmLiveUpdate
 
         lDecompressedByteCount = 0
 
-        For Each oEntry In oZip
-            If Not oEntry.IsDirectory Then
-                oStream = oZip.GetInputStream(oEntry)
-                sFilePath2 = sInstallPath & "\" & oEntry.Name.ToString.Replace("/", "\")
-                If Not Me.IsInFolder(sFilePath2, sInstallPath) Then
-                    Continue For
+        Try
+            For Each oEntry In oZip
+                If Not oEntry.IsDirectory Then
+                    sFilePath2 = sInstallPath & "\" & oEntry.Name.ToString.Replace("/", "\")
+                    If Not Me.IsInFolder(sFilePath2, sInstallPath) Then
+                        Continue For
+                    End If
+                    oStream = oZip.GetInputStream(oEntry)
+                    Me.MakeFolders(oEntry.Name, sInstallPath)
+                    lByteCount = Me.MakeFile(oStream, sFilePath2)
+                    oStream.Close()
+                    If _iContentLength > lDecompressedByteCount + lByteCount Then
+                        lDecompressedByteCount += lByteCount
+                        SetControlPropertyValue(Me.ProgressBar1, "Value", CInt(lDecompressedByteCount / 1000))
+                    End If
+                    RepaintForm()
                 End If
-                Me.MakeFolders(oEntry.Name, sInstallPath)
-                lByteCount = Me.MakeFile(oStream, sFilePath2)
-                If _iContentLength > lDecompressedByteCount + lByteCount Then
-                    lDecompressedByteCount += lByteCount
-                    SetControlPropertyValue(Me.ProgressBar1, "Value", CInt(lDecompressedByteCount / 1000))
-                End If
-                RepaintForm()
-            End If
-        Next
-
-        oZip.Close()
+            Next
+        Finally
+            oZip.Close()
+        End Try
         SetControlPropertyValue(Me.ProgressBar1, "Value", 0)
 
     End Sub
@@ -533,15 +539,17 @@ Public Class frmLiveUpdate
         iTotalByteCount = 2048
         iTotalWrittenCount = 0
 
-        Do
-            iReadCount = oStream.Read(aBuf, 0, iTotalByteCount)
-            If iReadCount > 0 Then
-                oFStream.Write(aBuf, 0, iReadCount)
-                iTotalWrittenCount += iReadCount
-            End If
-        Loop While iReadCount > 0
-
-        oFStream.Close()
+        Try
+            Do
+                iReadCount = oStream.Read(aBuf, 0, iTotalByteCount)
+                If iReadCount > 0 Then
+                    oFStream.Write(aBuf, 0, iReadCount)
+                    iTotalWrittenCount += iReadCount
+                End If
+            Loop While iReadCount > 0
+        Finally
+            oFStream.Close()
+        End Try
 
         Return iTotalWrittenCount
 
@@ -569,7 +577,7 @@ Public Class frmLiveUpdate
                 _oWebClient.Dispose()
                 'ends routine
                 SetControlPropertyValue(Me.ProgressBar1, "Value", 0)
-                Me.ContinueInstall()
+                Me.Invoke(New MethodInvoker(AddressOf Me.ContinueInstall))
                 Exit Sub
             End If
             _iTotalBytes += ReadCount
@@ -581,7 +589,11 @@ Public Class frmLiveUpdate
             Invoke(oDel, varInfo)
             _oStream.BeginRead(_DataBuffer, 0, 8192, AddressOf AsynDownload, Nothing)
         Catch ex As Exception
-            MsgBox(ex.Message)
+            _oStream.Close()
+            _oFile.Close()
+            _oWebClient.Dispose()
+            ' Mono hands on an error of the install (Invoke) wrapped.
+            MsgBox(If(TypeOf ex Is Reflection.TargetInvocationException, ex.InnerException, ex).Message)
         End Try
 
     End Sub
@@ -592,13 +604,15 @@ Public Class frmLiveUpdate
         End If
     End Sub 'DisplayBar
 
-    Private Sub DecryptFile(ByVal sPassword As String, ByVal sOldFilePath As String, ByVal sNewFilePath As String)
+    Private Function DecryptFile(ByVal sPassword As String, ByVal sOldFilePath As String, ByVal sNewFilePath As String) As Boolean
+        Dim okFile As FileStream = Nothing
+        Dim nkFile As FileStream = Nothing
         Try
             Dim key() As Byte
 
             key = New System.Text.UnicodeEncoding().GetBytes(sPassword.PadRight(8, "*"c))
-            Dim okFile As New FileStream(sOldFilePath, FileMode.Open)
-            Dim nkFile As New FileStream(sNewFilePath, FileMode.Create)
+            okFile = New FileStream(sOldFilePath, FileMode.Open)
+            nkFile = New FileStream(sNewFilePath, FileMode.Create)
             Dim rijn = New System.Security.Cryptography.RijndaelManaged
             Dim cryptoStream As New Security.Cryptography.CryptoStream(okFile, rijn.CreateDecryptor(key, key), Security.Cryptography.CryptoStreamMode.Read)
 
@@ -612,11 +626,16 @@ Public Class frmLiveUpdate
             nkFile.Close()
             cryptoStream.Close()
             okFile.Close()
+            Return True
         Catch ex As Exception
             MsgBox(ex.Message)
+            Return False
+        Finally
+            If nkFile IsNot Nothing Then nkFile.Close()
+            If okFile IsNot Nothing Then okFile.Close()
         End Try
 
-    End Sub
+    End Function
 
     Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
         Me.Close()
@@ -633,7 +652,7 @@ Public Class frmLiveUpdate
         Dim sLocation As String
         sLocation = oFileInfo.Directory.FullName
 
-        Return sLocation.ToLower.Replace("\bin", "")
+        Return System.Text.RegularExpressions.Regex.Replace(sLocation.ToLower, "\\bin$", "")
 
     End Function
 

@@ -16,6 +16,10 @@ Public Class LiveUpdateTests
         File.WriteAllText(Path.Combine(sFiles, "SP.sql"), "CREATE PROCEDURE GetReports AS SELECT 1" & vbCrLf & "--" & vbCrLf & "CREATE VIEW ReportNames AS SELECT ReportName FROM Report")
         File.WriteAllText(Path.Combine(sFiles, "bin/RpScheduler.exe"), "new scheduler")
         File.WriteAllText(Path.Combine(sFiles, "Default.aspx"), "new portal page")
+        ' A package as large as a real one, so that the download takes more than one read.
+        Dim aImage(1048575) As Byte
+        Call New Random(1).NextBytes(aImage)
+        File.WriteAllBytes(Path.Combine(sFiles, "bin/Portal.dll"), aImage)
         Dim sZip As String = Path.GetTempFileName()
         File.Delete(sZip)
         ZipFile.CreateFromDirectory(sFiles, sZip)
@@ -37,6 +41,16 @@ Public Class LiveUpdateTests
     End Function
 
     Public Sub DownloadAndInstallUpdatesFoldersDatabaseServiceSiteAndRegistry()
+        ' The install, which starts when the download ends on another thread, uses the form on its own.
+        Control.CheckForIllegalCrossThreadCalls = True
+        Try
+            InstallAndCheck()
+        Finally
+            Control.CheckForIllegalCrossThreadCalls = False
+        End Try
+    End Sub
+
+    Private Sub InstallAndCheck()
         Dim oForm As GalriTra.frmLiveUpdate = OpenLiveUpdate()
         Dim sStartup As String = Application.StartupPath.ToLower()
         Assert.Equal({"Default Web Site"}, Ctl(Of ComboBox)(oForm, "cbWebSite").Items.Cast(Of String))
@@ -68,6 +82,19 @@ Public Class LiveUpdateTests
         Assert.Equal("1.1", oReg.GetRegistryValue("VersionNumber"))
         Assert.True(oReg.GetRegistryValue("DBConnectionString").Contains("Password=portal;"))
         Assert.Equal({"Update is complete!"}, Messages)
+    End Sub
+
+    Public Sub AWrongPasswordStopsTheInstallBeforeItChangesAnything()
+        Dim oForm As GalriTra.frmLiveUpdate = OpenLiveUpdate()
+        Dim sBuild As String = New GalriTra.AppRegistry().GetRegistryValue("BuildNumber")
+        oForm.sPassword = "wrong"
+        SetText(oForm, "txtOldFolder", Run.Portal)
+        SetText(oForm, "txtNewFolder", sNew)
+        Click(oForm, "btnInstall")
+        WaitFor(Function() Messages.Count > 0 AndAlso Ctl(Of Label)(oForm, "Label1").Text = "", 30)
+        Assert.Equal({"Padding is invalid and cannot be removed."}, Messages)
+        Assert.False(Directory.Exists(sNew), "no new folder, so the user may try again")
+        Assert.Equal(sBuild, New GalriTra.AppRegistry().GetRegistryValue("BuildNumber"))
     End Sub
 
     Public Sub DownloadAndInstallRefusesWhatItCannotUpdate()

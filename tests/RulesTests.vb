@@ -42,6 +42,30 @@ Public Class RulesTests
         End Using
     End Sub
 
+    Public Sub ServiceInstallsWithAnInstallUtilThatWritesMoreThanAPipeHolds()
+        Const sAspNet As String = "SOFTWARE\Microsoft\ASP.NET\4.0.30319.0"
+        Dim sInstallUtil As String = CStr(Registry.LocalMachine.OpenSubKey(sAspNet).GetValue("Path"))
+        Dim sVerbose As String = Path.Combine(Run.Folder, "verbose/InstallUtil.exe")
+        Dim sExe As String = Path.Combine(Run.Folder, "svc/VerboseScheduler.exe")
+        Directory.CreateDirectory(Path.GetDirectoryName(sVerbose))
+        Directory.CreateDirectory(Path.GetDirectoryName(sExe))
+        File.WriteAllText(sExe, "service")
+        ' The stand-in, after 200 kB of output.
+        File.WriteAllText(sVerbose, "#!/bin/sh" & vbLf & "head -c 200000 /dev/zero | tr '\0' '.'" & vbLf &
+                          "exec mono '" & sInstallUtil & "/InstallUtil.exe' ""$@""" & vbLf)
+        Process.Start("chmod", "+x " & sVerbose).WaitForExit()
+        Registry.LocalMachine.OpenSubKey(sAspNet, True).SetValue("Path", Path.GetDirectoryName(sVerbose))
+        Try
+            Dim sOutput As String = ""
+            Dim oInstall As New Threading.Thread(Sub() sOutput = New GalriTra.WinServiceInstaller().InstallService(sExe, "VerboseScheduler", "Verbose")) With {.IsBackground = True}
+            oInstall.Start()
+            Assert.True(oInstall.Join(60000), "installed within a minute")
+            Assert.True(sOutput.Length > 200000 AndAlso sOutput.Contains("successfully installed"), sOutput.Substring(Math.Max(0, sOutput.Length - 200)))
+        Finally
+            Registry.LocalMachine.OpenSubKey(sAspNet, True).SetValue("Path", sInstallUtil)
+        End Try
+    End Sub
+
     Public Sub UninstallArgumentGoesToMsiexecWithoutAWindow()
         Dim oInfo As New ProcessStartInfo("mono", """" & Path.Combine(Run.Portal, "GalriTra.exe") & """ /u=setup.msi") With {.UseShellExecute = False, .RedirectStandardError = True}
         Using oProcess As Process = Process.Start(oInfo)
