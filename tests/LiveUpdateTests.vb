@@ -41,7 +41,7 @@ Public Class LiveUpdateTests
     End Function
 
     Public Sub DownloadAndInstallUpdatesFoldersDatabaseServiceSiteAndRegistry()
-        ' The install, which starts when the download ends on another thread, uses the form on its own.
+        ' The download ends on another thread; with this check, a use of the form from there fails the install.
         Control.CheckForIllegalCrossThreadCalls = True
         Try
             InstallAndCheck()

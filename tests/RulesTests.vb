@@ -50,7 +50,7 @@ Public Class RulesTests
         Directory.CreateDirectory(Path.GetDirectoryName(sVerbose))
         Directory.CreateDirectory(Path.GetDirectoryName(sExe))
         File.WriteAllText(sExe, "service")
-        ' The stand-in, after 200 kB of output.
+        ' InstallUtil's stand-in, started after 200 kB of output, as a verbose installer writes.
         File.WriteAllText(sVerbose, "#!/bin/sh" & vbLf & "head -c 200000 /dev/zero | tr '\0' '.'" & vbLf &
                           "exec mono '" & sInstallUtil & "/InstallUtil.exe' ""$@""" & vbLf)
         Process.Start("chmod", "+x " & sVerbose).WaitForExit()
