@@ -128,26 +128,26 @@ Public Class WinServiceInstaller
         p.Start()
         ' The output is read while the command runs, so a full pipe never blocks it.
         Dim oOutput As Threading.Tasks.Task(Of String) = p.StandardOutput.ReadToEndAsync()
-        p.WaitForExit(iSeconds * 1000)
+        Try
+            p.WaitForExit(iSeconds * 1000)
 
-        If Not p.HasExited Then
-            p.Kill()
+            If Not p.HasExited Then
+                p.Kill()
+                Throw New Exception("Command execution exceded 1 minute. " & sFilePath)
+            End If
+
+            Dim sCmdOutput As String = oOutput.Result
+
+            ' A non-zero exit code with some output returns the output, so the caller sees the tool's
+            ' own message.
+            If p.ExitCode <> 0 And sCmdOutput = "" Then
+                Throw New Exception("Non-zero Exit Code: " & p.ExitCode & ". " & sFilePath)
+            End If
+
+            Return sCmdOutput
+        Finally
             p.Close()
-            Throw New Exception("Command execution exceded 1 minute. " & sFilePath)
-        End If
-
-        Dim sCmdOutput As String = oOutput.Result
-
-        ' A non-zero exit code with some output returns the output, so the caller sees the tool's
-        ' own message.
-        If p.ExitCode <> 0 And sCmdOutput = "" Then
-            Dim iExitCode As Integer = p.ExitCode
-            p.Close()
-            Throw New Exception("Non-zero Exit Code: " & iExitCode & ". " & sFilePath)
-        End If
-        p.Close()
-
-        Return sCmdOutput
+        End Try
     End Function
 #End Region
 
