@@ -50,14 +50,14 @@ Public Class SqlServer
     ''' </summary>
     Public Function TestConnection() As Boolean
         Dim retVal As Boolean = True
-        Dim strSQL As New SqlConnection(strConnection)
+        Dim oConn As New SqlConnection(strConnection)
 
         Try
-            strSQL.Open()
+            oConn.Open()
         Catch ex As Exception
             retVal = False
         Finally
-            strSQL.Close()
+            oConn.Close()
         End Try
 
         Return retVal

@@ -65,11 +65,11 @@ Public Class WinServiceInstaller
 
     Private Sub UpdateServiceDescription(ByVal sServiceName As String, ByVal sDescription As String)
         Try
-            Dim c As RegistryKey
+            Dim oKey As RegistryKey
             ' Needs write access to HKLM. A missing key or a denied write is caught and ignored,
             ' and the install result is unchanged.
-            c = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("System").OpenSubKey("CurrentControlSet").OpenSubKey("Services").OpenSubKey(sServiceName, True)
-            c.SetValue("Description", sDescription)
+            oKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("System").OpenSubKey("CurrentControlSet").OpenSubKey("Services").OpenSubKey(sServiceName, True)
+            oKey.SetValue("Description", sDescription)
         Catch ex As Exception
             'Probably doesn't have permission to the key
         End Try
@@ -158,15 +158,15 @@ Public Class WinServiceInstaller
     ''' </summary>
     Private Function GetDotNetPath() As String
         Dim sBase As String = "SOFTWARE\Microsoft\ASP.NET"
-        Dim a As RegistryKey = Registry.LocalMachine.OpenSubKey(sBase, False)
-        Dim b As String() = a.GetSubKeyNames()
+        Dim oAspNetKey As RegistryKey = Registry.LocalMachine.OpenSubKey(sBase, False)
+        Dim aVersions As String() = oAspNetKey.GetSubKeyNames()
         'Since the .NET account may be on a user account, we need to get the path info from the registry
-        For i As Integer = 0 To b.Length - 1
-            Dim sVersion As String = b(i)
+        For i As Integer = 0 To aVersions.Length - 1
+            Dim sVersion As String = aVersions(i)
             If sVersion.Substring(0, 3) = "4.0" Then
-                Dim c As RegistryKey = a.OpenSubKey(sVersion)
-                If Not c.GetValue("Path") Is Nothing Then
-                    Dim sNetFrameworkPath As String = c.GetValue("Path")
+                Dim oVersionKey As RegistryKey = oAspNetKey.OpenSubKey(sVersion)
+                If Not oVersionKey.GetValue("Path") Is Nothing Then
+                    Dim sNetFrameworkPath As String = oVersionKey.GetValue("Path")
                     If Directory.Exists(sNetFrameworkPath) Then
                         Return sNetFrameworkPath
                     End If

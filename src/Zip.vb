@@ -13,7 +13,7 @@ Public Class Zip
         If sFilePath = "" Then Exit Sub
 
         Dim sTempFilePath As String
-        Dim FileStream As System.IO.Stream
+        Dim oEntryStream As System.IO.Stream
         Dim TotalBytes As Long
         Dim objZipFile As ZipFile
         Dim objEntry As ZipEntry
@@ -30,11 +30,11 @@ Public Class Zip
                     sTempFilePath = sInstallPath & "\" & objEntry.Name.ToString().Replace("/", "\")
                     ' Entries whose resolved path falls outside the install folder are skipped.
                     If IsInsideFolder(sTempFilePath, sInstallPath) Then
-                        FileStream = objZipFile.GetInputStream(objEntry)
+                        oEntryStream = objZipFile.GetInputStream(objEntry)
                         ' Parent folders must exist before File.Create opens the file.
                         Call MakeFolders(objEntry.Name, sInstallPath)
-                        TotalBytes = MakeFile(FileStream, sTempFilePath)
-                        FileStream.Close()
+                        TotalBytes = MakeFile(oEntryStream, sTempFilePath)
+                        oEntryStream.Close()
                     End If
                 End If
             Next

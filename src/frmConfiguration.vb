@@ -19,11 +19,11 @@ Public Class frmConfiguration
             ' shown in that mode.
             If sConfig.ToLower.StartsWith("/u=") Then
 
-                Dim _sArgs As String = sConfig.Split("=")(1)
+                Dim sArgs As String = sConfig.Split("=")(1)
 
                 ' msiexec is taken from the Windows System folder, not from the PATH.
                 Dim sPath As String = System.Environment.GetFolderPath(Environment.SpecialFolder.System)
-                Dim ps As New System.Diagnostics.ProcessStartInfo(sPath & "\msiexec.exe", "/i " & _sArgs)
+                Dim ps As New System.Diagnostics.ProcessStartInfo(sPath & "\msiexec.exe", "/i " & sArgs)
                 Process.Start(ps)
                 Me.Close()
                 Application.Exit()
@@ -38,8 +38,8 @@ Public Class frmConfiguration
     Private Sub lnk2000_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles lnk2000.LinkClicked
         ' The form is hidden while the modal setup dialog is open and shown again when it closes.
         Visible = False
-        Dim oFrom As New frmGalriTra("C:\Inetpub\wwwroot\ReportPortal")
-        oFrom.ShowDialog()
+        Dim oForm As New frmGalriTra("C:\Inetpub\wwwroot\ReportPortal")
+        oForm.ShowDialog()
         Visible = True
     End Sub
     Private Sub lkExit_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles lkExit.LinkClicked
@@ -47,8 +47,8 @@ Public Class frmConfiguration
     End Sub
     Private Sub lnk2005_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles lnk2005.LinkClicked
         Visible = False
-        Dim oFrom As New frmMeltazo2005("C:\Inetpub\wwwroot\ReportPortal")
-        oFrom.ShowDialog()
+        Dim oForm As New frmMeltazo2005("C:\Inetpub\wwwroot\ReportPortal")
+        oForm.ShowDialog()
         Visible = True
     End Sub
     ''' <summary>

@@ -117,7 +117,7 @@ Public Class frmGalriTra
         ListView1.SelectedItems(0).Remove()
     End Sub
 
-    Private Sub btnTest_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnTest.Click
+    Private Sub btnTest_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnTest.Click
         TestMeltazo()
     End Sub
 
@@ -245,7 +245,7 @@ Public Class frmGalriTra
         Dim fDatasourcesOld As New FileInfo(sDataSourcesPathOld)
         Dim oDatasources As New StringBuilder
         Dim items As ListViewItem.ListViewSubItemCollection
-        Dim sDataSource, sDescription, sXML, sURL, sConnect As String
+        Dim sDataSource, sDescription, sServer, sURL, sConnect As String
 
         ' The backup is made only once, so datasources_old.xml keeps the first version ever seen
         ' and later saves never refresh it. A copy error, such as datasources.xml not existing
@@ -270,10 +270,10 @@ Public Class frmGalriTra
         For i = 0 To ListView1.Items.Count - 1
             items = ListView1.Items(i).SubItems
             sDataSource = items(0).Text
-            sXML = items(1).Text
+            sServer = items(1).Text
             sDescription = items(2).Text
             sURL = items(3).Text
-            sConnect = "Provider=MSOLAP.2;Data Source=" & sXML
+            sConnect = "Provider=MSOLAP.2;Data Source=" & sServer
             oDatasources.Append(GetDataSource(sDataSource, sDescription, sURL, sConnect) & vbCrLf)
         Next
 
@@ -360,7 +360,7 @@ Public Class frmGalriTra
 
         Else
 
-            Dim conn As SqlClient.SqlDataReader
+            Dim oDr As SqlClient.SqlDataReader
             Dim sqlQuery As String
             Dim oHelper As Helper
             Dim oPass As Encoder
@@ -370,14 +370,14 @@ Public Class frmGalriTra
             sqlQuery = "SELECT NtUserId, NtPassword FROM AppUser WHERE UserName = 'admin'"
 
             oHelper = New Helper
-            conn = oHelper.GetDataReader(sqlQuery)
+            oDr = oHelper.GetDataReader(sqlQuery)
 
-            If conn.Read = True Then
+            If oDr.Read = True Then
                 oPass = New Encoder
-                txtUsername.Text = conn.GetValue(conn.GetOrdinal("NtUserId")) & ""
-                txtPassword.Text = oPass.Decrypt(conn.GetValue(conn.GetOrdinal("NtPassword")) & "")
+                txtUsername.Text = oDr.GetValue(oDr.GetOrdinal("NtUserId")) & ""
+                txtPassword.Text = oPass.Decrypt(oDr.GetValue(oDr.GetOrdinal("NtPassword")) & "")
             End If
-            conn.Close()
+            oDr.Close()
         End If
 
         ' The confirmation box is filled so that values loaded here pass the match check in

@@ -507,7 +507,7 @@ Public Class frmLiveUpdate
     Private Sub MakeFolders(ByVal sFilePath As String, ByVal sFolderPath As String)
 
         Dim iSlash As Integer
-        Dim oSub As String
+        Dim sSubFolder As String
         Dim sFolderPath2 As String
 
         iSlash = sFilePath.IndexOf("/")
@@ -517,9 +517,9 @@ Public Class frmLiveUpdate
         End If
 
         Do
-            oSub = sFilePath.Substring(0, iSlash)
+            sSubFolder = sFilePath.Substring(0, iSlash)
             iSlash = sFilePath.IndexOf("/", iSlash + 1)
-            sFolderPath2 = sFolderPath & "\" & oSub.Replace("/", "\")
+            sFolderPath2 = sFolderPath & "\" & sSubFolder.Replace("/", "\")
             If Not Directory.Exists(sFolderPath2) Then
                 Directory.CreateDirectory(sFolderPath2)
             End If
@@ -531,17 +531,17 @@ Public Class frmLiveUpdate
 
         Dim oFStream As FileStream
         Dim iReadCount As Integer
-        Dim iTotalByteCount As Integer
+        Dim iBufferSize As Integer
         Dim iTotalWrittenCount As Long
         Dim aBuf(2048) As Byte
 
         oFStream = File.OpenWrite(sTempFilePath)
-        iTotalByteCount = 2048
+        iBufferSize = 2048
         iTotalWrittenCount = 0
 
         Try
             Do
-                iReadCount = oStream.Read(aBuf, 0, iTotalByteCount)
+                iReadCount = oStream.Read(aBuf, 0, iBufferSize)
                 If iReadCount > 0 Then
                     oFStream.Write(aBuf, 0, iReadCount)
                     iTotalWrittenCount += iReadCount
@@ -605,34 +605,34 @@ Public Class frmLiveUpdate
     End Sub 'DisplayBar
 
     Private Function DecryptFile(ByVal sPassword As String, ByVal sOldFilePath As String, ByVal sNewFilePath As String) As Boolean
-        Dim okFile As FileStream = Nothing
-        Dim nkFile As FileStream = Nothing
+        Dim oEncryptedFile As FileStream = Nothing
+        Dim oDecryptedFile As FileStream = Nothing
         Try
             Dim key() As Byte
 
             key = New System.Text.UnicodeEncoding().GetBytes(sPassword.PadRight(8, "*"c))
-            okFile = New FileStream(sOldFilePath, FileMode.Open)
-            nkFile = New FileStream(sNewFilePath, FileMode.Create)
+            oEncryptedFile = New FileStream(sOldFilePath, FileMode.Open)
+            oDecryptedFile = New FileStream(sNewFilePath, FileMode.Create)
             Dim rijn = New System.Security.Cryptography.RijndaelManaged
-            Dim cryptoStream As New Security.Cryptography.CryptoStream(okFile, rijn.CreateDecryptor(key, key), Security.Cryptography.CryptoStreamMode.Read)
+            Dim cryptoStream As New Security.Cryptography.CryptoStream(oEncryptedFile, rijn.CreateDecryptor(key, key), Security.Cryptography.CryptoStreamMode.Read)
 
             Dim ReadValue As Integer = cryptoStream.ReadByte
             Do While ReadValue <> -1
-                nkFile.WriteByte(CByte(ReadValue))
+                oDecryptedFile.WriteByte(CByte(ReadValue))
                 ReadValue = cryptoStream.ReadByte
             Loop
 
 
-            nkFile.Close()
+            oDecryptedFile.Close()
             cryptoStream.Close()
-            okFile.Close()
+            oEncryptedFile.Close()
             Return True
         Catch ex As Exception
             MsgBox(ex.Message)
             Return False
         Finally
-            If nkFile IsNot Nothing Then nkFile.Close()
-            If okFile IsNot Nothing Then okFile.Close()
+            If oDecryptedFile IsNot Nothing Then oDecryptedFile.Close()
+            If oEncryptedFile IsNot Nothing Then oEncryptedFile.Close()
         End Try
 
     End Function

@@ -18,7 +18,7 @@ Public Class frmMeltazo2005
 
     End Sub
 
-    Private Sub frmGalriTra_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub frmMeltazo2005_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Me.Focus()
         Me.cboSecurity.SelectedIndex = 0
         Me.cbo64.SelectedIndex = 0
@@ -55,9 +55,9 @@ Public Class frmMeltazo2005
 
 
     Private Sub SetConnections()
-        Dim sConn As String = "SELECT ConnectionString FROM [Connection] WHERE ConnectionType = 2"
+        Dim sSql As String = "SELECT ConnectionString FROM [Connection] WHERE ConnectionType = 2"
         Dim oHelper As New Helper
-        Dim oDr As SqlDataReader = oHelper.GetDataReader(sConn)
+        Dim oDr As SqlDataReader = oHelper.GetDataReader(sSql)
         'load
         Dim sConnString As String
         Dim oEncoder As New Encoder
@@ -95,7 +95,7 @@ Public Class frmMeltazo2005
         UpdateDatasources()
     End Sub
 
-    Private Sub btnTest_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnTest.Click
+    Private Sub btnTest_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnTest.Click
         TestMeltazo()
     End Sub
 
@@ -173,12 +173,12 @@ Public Class frmMeltazo2005
     End Sub
 
     Private Sub UnzipIsapi(ByVal sFileName As String, ByVal sToFolder As String)
-        Dim sFilename64 As String = Application.StartupPath & "\" & sFileName
-        Dim oFile As New FileInfo(sFilename64)
+        Dim sFilePath As String = Application.StartupPath & "\" & sFileName
+        Dim oFile As New FileInfo(sFilePath)
         ' A missing bundled file only shows a message. SaveSettings still goes on to write the ini
         ' file and create the virtual directory.
         If Not oFile.Exists Then
-            MsgBox(sFilename64 & " does not exist.", , "ReportPortal")
+            MsgBox(sFilePath & " does not exist.", , "ReportPortal")
             Return
         End If
 
@@ -187,7 +187,7 @@ Public Class frmMeltazo2005
         End If
 
         Dim oZip As New Zip
-        oZip.Unzip(sFilename64, sToFolder)
+        oZip.Unzip(sFilePath, sToFolder)
     End Sub
 
     Function CopyIsapiFolder(ByVal sToFolder As String) As Boolean
@@ -414,7 +414,7 @@ Public Class frmMeltazo2005
 
     Protected Sub SetUser()
         Dim bUseSecurity As Boolean
-        Dim objI As DirectoryEntry
+        Dim oVDir As DirectoryEntry
         Dim sVirtualFolder As String
         Dim sServerName As String
         Dim sWebSiteID As String
@@ -429,9 +429,9 @@ Public Class frmMeltazo2005
         If Not bUseSecurity Then
             Try
                 'get anon settings from IIS
-                objI = New DirectoryEntry("IIS://" + sServerName + "/W3SVC/" + sWebSiteID + "/Root/" + sVirtualFolder)
-                txtUsername.Text = CStr(objI.Properties.Item("AnonymousUserName")(0))
-                txtPassword.Text = CStr(objI.Properties.Item("AnonymousUserPass")(0))
+                oVDir = New DirectoryEntry("IIS://" + sServerName + "/W3SVC/" + sWebSiteID + "/Root/" + sVirtualFolder)
+                txtUsername.Text = CStr(oVDir.Properties.Item("AnonymousUserName")(0))
+                txtPassword.Text = CStr(oVDir.Properties.Item("AnonymousUserPass")(0))
             Catch ex As Exception
                 ' When the virtual directory or its properties cannot be read, the fields are left
                 ' unchanged and the confirm box is not synced.
