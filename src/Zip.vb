@@ -14,7 +14,6 @@ Public Class Zip
 
         Dim sTempFilePath As String
         Dim oEntryStream As System.IO.Stream
-        Dim TotalBytes As Long
         Dim objZipFile As ZipFile
         Dim objEntry As ZipEntry
 
@@ -33,7 +32,7 @@ Public Class Zip
                         oEntryStream = objZipFile.GetInputStream(objEntry)
                         ' Parent folders must exist before File.Create opens the file.
                         Call MakeFolders(objEntry.Name, sInstallPath)
-                        TotalBytes = MakeFile(oEntryStream, sTempFilePath)
+                        MakeFile(oEntryStream, sTempFilePath)
                         oEntryStream.Close()
                     End If
                 End If

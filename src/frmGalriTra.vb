@@ -143,7 +143,6 @@ Public Class frmGalriTra
     Private Sub SelectItem()
 
         Dim items As ListViewItem.ListViewSubItemCollection
-        Dim sDescription, sURL As String
 
         ' Make sure an entry is selected.
         If ListView1.SelectedItems.Count <> 1 Then Return
@@ -152,8 +151,6 @@ Public Class frmGalriTra
 
         txtDataSource.Text = items(0).Text
         txtServerName.Text = items(1).Text
-        sDescription = items(2).Text
-        sURL = items(3).Text
 
     End Sub
 
@@ -394,7 +391,7 @@ Public Class frmGalriTra
     End Sub
 
     Protected Overloads Function TestMeltazo() As Boolean
-        Dim sServer, sURL, sMeltazoMsg As String
+        Dim sServer, sURL As String
         Dim bValid As Boolean
         Dim bSecurity As Boolean
         bSecurity = (cboSecurity.SelectedIndex = 1)
@@ -432,8 +429,7 @@ Public Class frmGalriTra
         End If
 
         If bValid = False Then
-            sMeltazoMsg = GetMeltazoMsg()
-            MsgBox(sMeltazoMsg)
+            MsgBox(GetMeltazoMsg())
         Else
             MsgBox("Successfully connected to MELTAZO service on: " & sURL)
         End If
@@ -444,7 +440,6 @@ Public Class frmGalriTra
         Dim sMeltazoFolder As String
         Dim sDataSourcesPath As String
         Dim xmlDoc As XmlDocument
-        Dim sMsg As String
 
         'get datasources.xml path
         sMeltazoFolder = GetMeltazoFolder()
@@ -455,7 +450,6 @@ Public Class frmGalriTra
             ' If the file cannot be loaded, the list stays empty and no message is shown.
             xmlDoc.Load(sDataSourcesPath)
         Catch ex As Exception
-            sMsg = ex.Message
             Exit Sub
         End Try
 
@@ -486,15 +480,11 @@ Public Class frmGalriTra
     End Sub
 
     Private Sub btnRestartIIS_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnRestartIIS.Click
-        Dim sMsg As String
-
-        Dim objProc As System.Diagnostics.Process
         Try
             ' iisreset is started and not waited for, so the form stays usable while IIS restarts.
-            objProc = System.Diagnostics.Process.Start("iisreset")
+            System.Diagnostics.Process.Start("iisreset")
         Catch ex As Exception
-            sMsg = ex.Message
-            MsgBox(sMsg)
+            MsgBox(ex.Message)
         End Try
 
     End Sub
@@ -535,12 +525,10 @@ Public Class frmGalriTra
 
     Private Sub btnGo_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnGo.Click
 
-        Dim objProc As System.Diagnostics.Process
         Try
-            objProc = System.Diagnostics.Process.Start("IExplore.exe", txtURL.Text)
+            System.Diagnostics.Process.Start("IExplore.exe", txtURL.Text)
         Catch ex As Exception
-            Dim sMsg As String = ex.Message
-            MsgBox(sMsg)
+            MsgBox(ex.Message)
         End Try
 
 

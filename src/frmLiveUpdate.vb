@@ -135,7 +135,6 @@ Public Class frmLiveUpdate
         Dim bChange As Boolean
         Dim i As Integer
         Dim oArray As Array
-        Dim oValue As Object
         Dim objDEApp As DirectoryServices.DirectoryEntry
         Dim sTemp As String
         Dim sApp20 As String
@@ -165,8 +164,7 @@ Public Class frmLiveUpdate
         sIIsPath = "IIS:/" & sWebSvs & sRoot & sVirtualDirName
         objDEApp = New DirectoryServices.DirectoryEntry(sIIsPath)
 
-        oValue = objDEApp.Properties("ScriptMaps").Value
-        oArray = CType(oValue, Array)
+        oArray = objDEApp.Properties("ScriptMaps").Value
 
         bChange = False
         For i = 0 To oArray.Length - 1
@@ -830,9 +828,8 @@ Public Class frmLiveUpdate
 
         If File.Exists(sServicePath) Then
             Dim oInstaller As New WinServiceInstaller
-            Dim sMessage As String = ""
             Try
-                sMessage = oInstaller.UninstallService(sServicePath, Me._sServiceName)
+                oInstaller.UninstallService(sServicePath, Me._sServiceName)
             Catch ex As Exception
             End Try
         End If

@@ -430,8 +430,8 @@ Public Class frmMeltazo2005
             Try
                 'get anon settings from IIS
                 oVDir = New DirectoryEntry("IIS://" + sServerName + "/W3SVC/" + sWebSiteID + "/Root/" + sVirtualFolder)
-                txtUsername.Text = CStr(oVDir.Properties.Item("AnonymousUserName")(0))
-                txtPassword.Text = CStr(oVDir.Properties.Item("AnonymousUserPass")(0))
+                txtUsername.Text = oVDir.Properties.Item("AnonymousUserName")(0)
+                txtPassword.Text = oVDir.Properties.Item("AnonymousUserPass")(0)
             Catch ex As Exception
                 ' When the virtual directory or its properties cannot be read, the fields are left
                 ' unchanged and the confirm box is not synced.
