@@ -399,8 +399,7 @@ Public Class frmGalriTra
         sServer = txtServerName.Text
         If sServer = "" Then
             MsgBox("Server Name is blank.")
-            ' Tab 1 is the DataSources.xml page, where the server name is entered.
-            TabControl1.SelectTab(1)
+            TabControl1.SelectTab(tabDataSources)
             Return (False)
         End If
 

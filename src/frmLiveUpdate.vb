@@ -558,7 +558,7 @@ Public Class frmLiveUpdate
         _oWebClient = New Net.WebClient
         _oStream = _oWebClient.OpenRead(sUrl)
         _oFile = New FileStream(sFilePath, FileMode.Create)
-        _oStream.BeginRead(_DataBuffer, 0, 8192, AddressOf AsynDownload, Nothing)
+        _oStream.BeginRead(_DataBuffer, 0, _DataBuffer.Length, AddressOf AsynDownload, Nothing)
 
     End Sub
 
@@ -585,7 +585,7 @@ Public Class frmLiveUpdate
             varInfo(0) = _iTotalBytes
             oDel = New BarInvoker(AddressOf DisplayBar)
             Invoke(oDel, varInfo)
-            _oStream.BeginRead(_DataBuffer, 0, 8192, AddressOf AsynDownload, Nothing)
+            _oStream.BeginRead(_DataBuffer, 0, _DataBuffer.Length, AddressOf AsynDownload, Nothing)
         Catch ex As Exception
             _oStream.Close()
             _oFile.Close()
