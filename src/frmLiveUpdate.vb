@@ -65,25 +65,25 @@ Public Class frmLiveUpdate
 
     End Sub
 
-    Private Function GetDisplayConnectionString(ByVal s As String) As String
+    Private Function GetDisplayConnectionString(ByVal sConnect As String) As String
 
         Dim sArray() As String
         Dim sString As String
         Dim i As Integer
-        Dim oElement As String
-        Dim oElementArray() As String
+        Dim sElement As String
+        Dim aElementParts() As String
         Dim sName As String
         Dim sValue As String
 
-        sArray = s.Split(";")
+        sArray = sConnect.Split(";")
         sString = ""
         For i = 0 To sArray.Length - 1
-            oElement = Trim(sArray(i))
-            If oElement <> "" Then
-                oElementArray = oElement.Split("=")
-                If oElementArray.Length = 2 Then
-                    sName = oElementArray(0)
-                    sValue = oElementArray(1)
+            sElement = Trim(sArray(i))
+            If sElement <> "" Then
+                aElementParts = sElement.Split("=")
+                If aElementParts.Length = 2 Then
+                    sName = aElementParts(0)
+                    sValue = aElementParts(1)
                     If LCase(sName) = "password" Or LCase(sName) = "pwd" Then
                         Me.sConnectionStringPassword = sValue
                         sString = sString & sName & "=" & "********" & ";"
@@ -98,25 +98,25 @@ Public Class frmLiveUpdate
 
     End Function
 
-    Private Function GetPasswordedConnectionString(ByVal s As String) As String
+    Private Function GetPasswordedConnectionString(ByVal sConnect As String) As String
 
         Dim sArray() As String
         Dim sString As String
         Dim i As Integer
-        Dim oElement As String
-        Dim oElementArray() As String
+        Dim sElement As String
+        Dim aElementParts() As String
         Dim sName As String
         Dim sValue As String
 
-        sArray = s.Split(";")
+        sArray = sConnect.Split(";")
         sString = ""
         For i = 0 To sArray.Length - 1
-            oElement = Trim(sArray(i))
-            If oElement <> "" Then
-                oElementArray = oElement.Split("=")
-                If oElementArray.Length = 2 Then
-                    sName = oElementArray(0)
-                    sValue = oElementArray(1)
+            sElement = Trim(sArray(i))
+            If sElement <> "" Then
+                aElementParts = sElement.Split("=")
+                If aElementParts.Length = 2 Then
+                    sName = aElementParts(0)
+                    sValue = aElementParts(1)
                     If (LCase(sName) = "password" Or LCase(sName) = "pwd") And sValue = "********" Then
                         sString = sString & sName & "=" & Me.sConnectionStringPassword & ";"
                     Else
@@ -414,13 +414,13 @@ Public Class frmLiveUpdate
 
             Dim WshShell = CreateObject("WScript.Shell")
 
-            Dim sCommonDesktop As String = WshShell.SpecialFolders("AllUsersPrograms")
-            If sCommonDesktop = "" Then
+            Dim sCommonPrograms As String = WshShell.SpecialFolders("AllUsersPrograms")
+            If sCommonPrograms = "" Then
                 Exit Sub
             End If
 
             ' Shortcuts must be .LNK files...
-            sFileName = sCommonDesktop & "\ReportPortal\Application Setup.lnk"
+            sFileName = sCommonPrograms & "\ReportPortal\Application Setup.lnk"
 
             If System.IO.File.Exists(sFileName) Then
                 System.IO.File.Delete(sFileName)
@@ -673,7 +673,7 @@ Public Class frmLiveUpdate
 
         Dim oRoot As System.DirectoryServices.DirectoryEntry
         Dim iSiteNum As Integer
-        Dim oVirtualDir As DirectoryServices.DirectoryEntry
+        Dim oWebSite As DirectoryServices.DirectoryEntry
         Dim sName As String
         Dim sComment As String
 
@@ -681,10 +681,10 @@ Public Class frmLiveUpdate
         iSiteNum = 0
         Me._oWebSites = New Hashtable
 
-        For Each oVirtualDir In oRoot.Children
-            If oVirtualDir.SchemaClassName = "IIsWebServer" Then
-                sName = oVirtualDir.Name
-                sComment = oVirtualDir.Properties("ServerComment").Value
+        For Each oWebSite In oRoot.Children
+            If oWebSite.SchemaClassName = "IIsWebServer" Then
+                sName = oWebSite.Name
+                sComment = oWebSite.Properties("ServerComment").Value
                 Me.cbWebSite.Items.Add(sComment)
                 Me._oWebSites.Item(iSiteNum) = sName
                 iSiteNum += 1

@@ -1,4 +1,4 @@
-' The classes the jobs rest on, and the calls that have no caller inside the program.
+' The classes the setup windows and Live Update rest on, and the calls that have no caller inside the program.
 Imports Microsoft.Win32
 
 Public Class RulesTests
